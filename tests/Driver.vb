@@ -8,6 +8,7 @@ Module Driver
         info.WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory
         info.UseShellExecute = False
         info.RedirectStandardOutput = True
+        info.EnvironmentVariables("MONO_CONFIG") = System.IO.Path.Combine(info.WorkingDirectory, "mono-serial.config")
         Using p As System.Diagnostics.Process = System.Diagnostics.Process.Start(info)
             lines = p.StandardOutput.ReadToEnd().TrimEnd(ControlChars.Lf).Split(ControlChars.Lf)
             p.WaitForExit()
