@@ -310,9 +310,16 @@ Module UNOdriver
         ' Receiving function
         Dim Incoming As String = ""
         Using Mycomm As System.IO.Ports.SerialPort = My.Computer.Ports.OpenSerialPort("COM10")
+            ' ReadLine never returns Nothing: once no further line comes within ReadTimeout it
+            ' throws TimeoutException, which ends the collection.
+            Mycomm.ReadTimeout = 1000
             While True
                 ' ReadLine strips the line terminator.
-                Dim [iS] As String = Mycomm.ReadLine
+                Dim [iS] As String = Nothing
+                Try
+                    [iS] = Mycomm.ReadLine
+                Catch ex As TimeoutException
+                End Try
 
                 If [iS] Is Nothing Then
                     Exit While
