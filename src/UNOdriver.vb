@@ -288,7 +288,6 @@ Module UNOdriver
     ''' </summary>
     Public Function SendSerialData(ByVal data As String) As String
         Dim getback As String = ""
-        Dim returnchart As String
         Using Mycomm As System.IO.Ports.SerialPort = My.Computer.Ports.OpenSerialPort("COM10")
             ' Write adds no line terminator. The controller must recognise the word without a
             ' newline.
@@ -338,7 +337,6 @@ Module UNOdriver
     ''' </summary>
     Public Function MOTOdrive(ByVal data As String) As String
         Dim answer As Boolean
-        Dim returnchart As String
         Dim Mycomm As System.IO.Ports.SerialPort
         Mycomm = My.Computer.Ports.OpenSerialPort("COM10")
 
