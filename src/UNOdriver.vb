@@ -314,18 +314,18 @@ Module UNOdriver
             Mycomm.ReadTimeout = 1000
             While True
                 ' ReadLine strips the line terminator.
-                Dim [iS] As String = Nothing
+                Dim line As String = Nothing
                 Try
-                    [iS] = Mycomm.ReadLine
+                    line = Mycomm.ReadLine
                 Catch ex As TimeoutException
                 End Try
 
-                If [iS] Is Nothing Then
+                If line Is Nothing Then
                     Exit While
                 End If
                 ' Each line is re-terminated with vbNewLine, so two replies "A" and "B" give "A" &
                 ' vbNewLine & "B" & vbNewLine.
-                Incoming &= [iS] + vbNewLine
+                Incoming &= line + vbNewLine
             End While
         End Using
         Return Incoming
