@@ -288,7 +288,7 @@ Module UNOdriver
     ''' </summary>
     Public Function SendSerialData(ByVal data As String) As String
         Dim getback As String = ""
-        Using Mycomm As System.IO.Ports.SerialPort = My.Computer.Ports.OpenSerialPort("COM10")
+        Using Mycomm As SerialPort = My.Computer.Ports.OpenSerialPort("COM10")
             ' Write adds no line terminator. The controller must recognise the word without a
             ' newline.
             Mycomm.Write(data)
@@ -308,7 +308,7 @@ Module UNOdriver
     Public Function ReceiveSerialData() As String
         ' Receiving function
         Dim Incoming As String = ""
-        Using Mycomm As System.IO.Ports.SerialPort = My.Computer.Ports.OpenSerialPort("COM10")
+        Using Mycomm As SerialPort = My.Computer.Ports.OpenSerialPort("COM10")
             ' ReadLine never returns Nothing: once no further line comes within ReadTimeout it
             ' throws TimeoutException, which ends the collection.
             Mycomm.ReadTimeout = 1000
@@ -337,7 +337,7 @@ Module UNOdriver
     ''' </summary>
     Public Function MOTOdrive(ByVal data As String) As String
         Dim answer As Boolean
-        Dim Mycomm As System.IO.Ports.SerialPort
+        Dim Mycomm As SerialPort
         Mycomm = My.Computer.Ports.OpenSerialPort("COM10")
 
         Try
